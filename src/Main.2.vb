@@ -1,6 +1,6 @@
 Imports DxLibDLL
 Imports System.IO
-Imports System.Threading
+Imports Thread = System.Threading.Thread
 
 Partial Module Main
     ''' <summary>

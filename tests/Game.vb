@@ -1,0 +1,136 @@
+' Starts the real game in its own copy of the output folder, with its own HOME, under the X display
+' of the test run, and drives it with xdotool as a player would.
+Public NotInheritable Class Game
+    Implements IDisposable
+
+    Public Const Settings As String = "1,True,True,3,True,True,False,RePlay1.dat,TESTPLAYER"
+    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ocha-" & Guid.NewGuid().ToString("N"))
+    Private Process As Process
+    Private Window As String
+
+    ' settings: the nine lines of Data\setting.dat, comma-separated.
+    Public Sub New(Optional setting As String = Settings)
+        Dim output As String = Path.Combine(Root, "src", "bin", "Debug", "net48")
+        For Each file As String In Directory.GetFiles(output)
+            CopyTo(file, Folder)
+        Next
+        For Each part As String In {"Aka", "Data"}
+            For Each file As String In Directory.GetFiles(Path.Combine(Root, "src", part))
+                CopyTo(file, Path.Combine(Folder, part))
+            Next
+        Next
+        File.WriteAllLines(DataFile("setting.dat"), setting.Split(","c))
+        Start()
+    End Sub
+
+    ' Starts the program from its folder, as the README does, and waits for its window.
+    Public Sub Start()
+        Dim info As New ProcessStartInfo("mono", "お茶シューティング.exe") With {.WorkingDirectory = Folder, .UseShellExecute = False}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        info.EnvironmentVariables("HOME") = Path.Combine(Folder, "home")
+        Process = Process.Start(info)
+        Assert.True(WaitFor(Function() Windows().Length = 1), "the game window did not open")
+        Window = Windows()(0)
+        Threading.Thread.Sleep(1000)
+    End Sub
+
+    Public Function DataFile(name As String) As String
+        Return Path.Combine(Folder, "Data", name)
+    End Function
+
+    ' Holds the keys (xdotool names, space-separated) down for a few frames.
+    Public Sub Press(keys As String, Optional milliseconds As Integer = 200)
+        Xdotool("keydown " & keys)
+        Threading.Thread.Sleep(milliseconds)
+        Xdotool("keyup " & keys)
+        Threading.Thread.Sleep(100)
+    End Sub
+
+    ' Answers the open input box with the text and Enter.
+    Public Sub Answer(text As String)
+        Assert.True(WaitFor(Function() Windows().Length > 1), "no dialog opened")
+        Threading.Thread.Sleep(500)
+        Xdotool("type --delay 30 " & text)
+        Xdotool("key Return")
+        Assert.True(WaitFor(Function() Windows().Length = 1), "the dialog stayed open")
+    End Sub
+
+    ' Opens the debug console (F3) and enters one command.
+    Public Sub Command(text As String)
+        Press("F3")
+        Answer(text)
+    End Sub
+
+    Public Function DialogOpen() As Boolean
+        Return Windows().Length > 1
+    End Function
+
+    Public Function Replay(Optional name As String = "RePlay1.dat") As String()
+        Using stream As New FileStream(DataFile(name), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), reader As New StreamReader(stream)
+            Return reader.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        End Using
+    End Function
+
+    ' The last replay line: Px, Py, BallPattern and the fire flag of the latest frame.
+    Public Function LastFrame() As Double()
+        Return Replay().Last().Split(","c).Select(Function(v) Double.Parse(v)).ToArray()
+    End Function
+
+    ' The window's picture as it is now.
+    Public Function Shot() As Bitmap
+        Dim file As String = Path.Combine(Folder, "shot.png")
+        Run("import", "-window " & Window & " " & file)
+        Using loaded As New Bitmap(file)
+            Return New Bitmap(loaded)
+        End Using
+    End Function
+
+    ' The user settings file that My.Settings saved under the game's HOME, or "" before any save.
+    Public Function SavedSettings() As String
+        Dim home As String = Path.Combine(Folder, "home")
+        If Not Directory.Exists(home) Then Return ""
+        Return String.Concat(Directory.GetFiles(home, "user.config", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
+    End Function
+
+    Public Function Exited(Optional seconds As Integer = 10) As Boolean
+        Return Process.WaitForExit(seconds * 1000)
+    End Function
+
+    Public Shared Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 20) As Boolean
+        Dim clock As Stopwatch = Stopwatch.StartNew()
+        Do Until condition()
+            If clock.Elapsed.TotalSeconds > seconds Then Return False
+            Threading.Thread.Sleep(100)
+        Loop
+        Return True
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Process.HasExited Then Process.Kill()
+        Process.WaitForExit()
+        Directory.Delete(Folder, True)
+    End Sub
+
+    Private Shared Function Windows() As String()
+        Return Run("xdotool", "search --onlyvisible --name .").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    Private Shared Sub Xdotool(arguments As String)
+        Run("xdotool", arguments)
+    End Sub
+
+    Private Shared Function Run(program As String, arguments As String) As String
+        Dim info As New ProcessStartInfo(program, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using started As Process = Process.Start(info)
+            Dim text As String = started.StandardOutput.ReadToEnd()
+            started.WaitForExit()
+            Return text
+        End Using
+    End Function
+
+    Private Shared Sub CopyTo(file As String, folder As String)
+        Directory.CreateDirectory(folder)
+        IO.File.Copy(file, Path.Combine(folder, Path.GetFileName(file)))
+    End Sub
+End Class
