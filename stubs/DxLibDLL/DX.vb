@@ -46,6 +46,7 @@ Namespace DxLibDLL
 
         Private Shared Window As Form
         Private Shared Closed As Boolean
+        Private Shared Refocus As Boolean
         Private Shared Windowed As Boolean = True
         Private Shared Title As String = ""
         Private Shared ReadOnly Back As New Bitmap(ScreenWidth, ScreenHeight)
@@ -69,8 +70,12 @@ Namespace DxLibDLL
                     .StartPosition = FormStartPosition.CenterScreen, .BackColor = Color.Black}
                 AddHandler Window.KeyDown, Sub(sender, e) Held.Add(e.KeyCode)
                 AddHandler Window.KeyUp, Sub(sender, e) Held.Remove(e.KeyCode)
-                ' A dialog that takes the focus also takes the key releases, so no key stays down.
-                AddHandler Window.LostFocus, Sub(sender, e) Held.Clear()
+                ' A dialog that takes the focus also takes the key releases, so no key stays down;
+                ' once the dialog has closed, the window takes the focus back.
+                AddHandler Window.LostFocus, Sub(sender, e)
+                                                 Held.Clear()
+                                                 Refocus = Application.OpenForms.Count > 1
+                                             End Sub
                 AddHandler Window.Paint, Sub(sender, e) Present(e.Graphics)
                 AddHandler Window.FormClosed, Sub(sender, e) Closed = True
                 Closed = False
@@ -95,7 +100,7 @@ Namespace DxLibDLL
         End Function
 
         Public Shared Function ProcessMessage() As Integer
-            Application.DoEvents()
+            PumpMessages()
             Return If(Closed OrElse Window Is Nothing, -1, 0)
         End Function
 
@@ -224,7 +229,7 @@ Namespace DxLibDLL
         ' 1 while the key is held down in the window, else 0. The window's pending messages are
         ' handled first, so that a loop that calls nothing else still sees the keyboard as it is.
         Public Shared Function CheckHitKey(keyCode As Integer) As Integer
-            Application.DoEvents()
+            PumpMessages()
             Return If(Held.Contains(keyCode), 1, 0)
         End Function
 
@@ -248,6 +253,15 @@ Namespace DxLibDLL
         Public Shared Function PlaySoundDX(fileName As String, playType As Integer) As Integer
             Return If(File.Exists(LocalPath(fileName)), 0, -1)
         End Function
+
+        Private Shared Sub PumpMessages()
+            Application.DoEvents()
+            If Refocus AndAlso Window IsNot Nothing AndAlso Application.OpenForms.Count = 1 Then
+                Refocus = False
+                Window.Activate()
+                Window.Focus()
+            End If
+        End Sub
 
         Private Shared Function DrawPolygon(points As Point(), color As UInteger, fillFlag As Integer) As Integer
             If fillFlag = [FALSE] Then

@@ -1,0 +1,46 @@
+Public Class StageTests
+    ' The stage label "StageN" is drawn at (0, 50) for the first frames of a stage.
+    Private Shared Function Label(shot As Bitmap) As Integer()
+        Dim pixels As New List(Of Integer)
+        For y As Integer = 50 To 70
+            For x As Integer = 0 To 70
+                pixels.Add(shot.GetPixel(x, y).ToArgb())
+            Next
+        Next
+        Return pixels.ToArray()
+    End Function
+
+    ' Job 4: stage 1 plays Data\Map1.dat with no fallback message box, and when it ends
+    ' (DEBUG?MAPRELOAD) stage 2 follows with its own map and label.
+    <Fact>
+    Public Sub StageLoadsItsMapAndTheNextStageFollows()
+        Using game As New Game()
+            game.Press("Return")
+            Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
+            Assert.False(game.DialogOpen())
+            Dim stage1 As Integer() = Label(game.Shot())
+            Assert.Contains(Color.White.ToArgb(), stage1)
+
+            game.Command("DEBUG?MAPRELOAD")
+            Assert.True(Game.WaitFor(Function() game.Replay().SkipWhile(Function(l) l <> "MAPRELOAD").Count() > 2))
+            Assert.False(game.DialogOpen())
+            Dim stage2 As Integer() = Label(game.Shot())
+            Assert.Contains(Color.White.ToArgb(), stage2)
+            Assert.NotEqual(stage1, stage2)
+        End Using
+    End Sub
+
+    ' Job 16: a broken map file brings the message box, then a random map that still plays.
+    <Fact>
+    Public Sub BrokenMapFallsBackToARandomMap()
+        Using game As New Game()
+            File.WriteAllText(game.DataFile("Map1.dat"), "broken")
+            game.Press("Return")
+            Assert.True(Game.WaitFor(AddressOf game.DialogOpen))
+            Threading.Thread.Sleep(500)
+            game.Press("Return")
+            Assert.True(Game.WaitFor(Function() game.Replay().Length > 20))
+            Assert.False(game.DialogOpen())
+        End Using
+    End Sub
+End Class
