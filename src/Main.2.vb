@@ -9,6 +9,15 @@ Partial Module Main
     ''' </summary>
     <STAThread>
     Public Sub Main()
+        ' Once a second, the frame count kept at 390 is copied to FPSNum for the display at
+        ' 2759 and started again.
+        Task.Run(Sub()
+                     Do
+                         Thread.Sleep(1000)
+                         FPSNum = FPS
+                         FPS = 0
+                     Loop
+                 End Sub)
 
 ' Every return to the title comes back here: from the ending (314), the end of a replay (424) and
 ' game over (2957, 2974). That re-runs initialization, reloads BGM and settings, and resets Score,
@@ -451,15 +460,6 @@ reck:
             ' map takes 9600 frames.
             MapNum = 0
             E18Sco = -1000
-            ' Once a second, the frame count kept at 390 is copied to FPSNum for the display at
-            ' 2759 and started again.
-            Task.Run(Sub()
-                         Do
-                             Thread.Sleep(1000)
-                             FPSNum = FPS
-                             FPS = 0
-                         Loop
-                     End Sub)
 
             DX.ClearDrawScreen()
             DX.DrawString(0, 0, "LET'SGO!", DX.GetColor(255, 255, 255))

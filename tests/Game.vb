@@ -39,21 +39,36 @@ Public NotInheritable Class Game
         Return Path.Combine(Folder, "Data", name)
     End Function
 
-    ' Holds the keys (xdotool names, space-separated) down for a few frames.
+    ' Writes Data\MapN.dat with the given column count and enemies (row, column, enemy number).
+    Public Sub WriteMap(number As Integer, columns As Integer, ParamArray cells As (Row As Integer, Column As Integer, Enemy As Integer)())
+        Dim map(23, columns - 1) As Integer
+        For Each cell In cells
+            map(cell.Row - 1, cell.Column - 1) = cell.Enemy
+        Next
+        Dim lines As New List(Of String) From {columns.ToString()}
+        For row As Integer = 0 To 23
+            lines.Add(String.Join(".", Enumerable.Range(0, columns).Select(Function(column) map(row, column))))
+        Next
+        File.WriteAllLines(DataFile("Map" & number & ".dat"), lines)
+    End Sub
+
+    ' Holds the keys (xdotool names, space-separated) down for a few frames, and lets go of them
+    ' in the reverse order.
     Public Sub Press(keys As String, Optional milliseconds As Integer = 200)
         Xdotool("keydown " & keys)
         Threading.Thread.Sleep(milliseconds)
-        Xdotool("keyup " & keys)
+        Xdotool("keyup " & String.Join(" ", keys.Split(" "c).Reverse()))
         Threading.Thread.Sleep(100)
     End Sub
 
-    ' Answers the open input box with the text and Enter.
-    Public Sub Answer(text As String)
-        Assert.True(WaitFor(Function() Windows().Length > 1), "no dialog opened")
+    ' Types the text and Enter into the dialog that opens, and waits for that dialog to close.
+    Public Sub Answer(Optional text As String = "")
+        Assert.True(WaitFor(AddressOf DialogOpen), "no dialog opened")
+        Dim dialog As String = Windows().First(Function(w) w <> Window)
         Threading.Thread.Sleep(500)
-        Xdotool("type --delay 30 " & text)
+        If text <> "" Then Xdotool("type --delay 30 " & text)
         Xdotool("key Return")
-        Assert.True(WaitFor(Function() Windows().Length = 1), "the dialog stayed open")
+        Assert.True(WaitFor(Function() Not Windows().Contains(dialog)), "the dialog stayed open")
     End Sub
 
     ' Opens the debug console (F3) and enters one command.
@@ -64,6 +79,20 @@ Public NotInheritable Class Game
 
     Public Function DialogOpen() As Boolean
         Return Windows().Length > 1
+    End Function
+
+    ' Whether any pixel of the shot inside the rectangle passes the test.
+    Public Shared Function Shows(shot As Bitmap, area As Rectangle, test As Func(Of Color, Boolean)) As Boolean
+        For y As Integer = area.Top To area.Bottom - 1
+            For x As Integer = area.Left To area.Right - 1
+                If test(shot.GetPixel(x, y)) Then Return True
+            Next
+        Next
+        Return False
+    End Function
+
+    Public Shared Function Pixel(shot As Bitmap, x As Integer, y As Integer) As Integer
+        Return shot.GetPixel(x, y).ToArgb() And &HFFFFFF
     End Function
 
     Public Function Replay(Optional name As String = "RePlay1.dat") As String()
@@ -86,11 +115,17 @@ Public NotInheritable Class Game
         End Using
     End Function
 
-    ' The user settings file that My.Settings saved under the game's HOME, or "" before any save.
-    Public Function SavedSettings() As String
+    ' The values that My.Settings saved in user.config under the game's HOME; none before a save.
+    Public Function Saved() As Dictionary(Of String, String)
+        Dim values As New Dictionary(Of String, String)
         Dim home As String = Path.Combine(Folder, "home")
-        If Not Directory.Exists(home) Then Return ""
-        Return String.Concat(Directory.GetFiles(home, "user.config", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
+        If Not Directory.Exists(home) Then Return values
+        For Each file As String In Directory.GetFiles(home, "user.config", SearchOption.AllDirectories)
+            For Each setting In XElement.Load(file).Descendants("setting")
+                values(setting.Attribute("name").Value) = setting.Element("value").Value.Trim()
+            Next
+        Next
+        Return values
     End Function
 
     Public Function Exited(Optional seconds As Integer = 10) As Boolean

@@ -57,6 +57,7 @@ Namespace DxLibDLL
         Private Shared TransColor As Color = Color.Black
         Private Shared ReadOnly Graphs As New List(Of Bitmap)
         Private Shared ReadOnly GraphTransColors As New List(Of Color)
+        Private Shared ReadOnly Pictures As New Dictionary(Of String, Bitmap)
         Private Shared ReadOnly Held As New HashSet(Of Integer)
         Private Shared ReadOnly Sounds As New List(Of String)
         Private Shared ReadOnly Playing As New HashSet(Of Integer)
@@ -183,17 +184,22 @@ Namespace DxLibDLL
             Return 0
         End Function
 
-        ' Loads an image from a path relative to the working folder; -1 when it can't be read.
+        ' Loads an image from a path relative to the working folder; -1 when it can't be read. The
+        ' game loads some pictures on every frame, so each file is read once and its handles share
+        ' the picture.
         Public Shared Function LoadGraph(fileName As String) As Integer
             Dim path As String = LocalPath(fileName)
             If Not File.Exists(path) Then Return -1
-            Try
-                Using loaded As New Bitmap(path)
-                    Graphs.Add(New Bitmap(loaded))
-                End Using
-            Catch ex As ArgumentException
-                Return -1
-            End Try
+            If Not Pictures.ContainsKey(path) Then
+                Try
+                    Using loaded As New Bitmap(path)
+                        Pictures(path) = New Bitmap(loaded)
+                    End Using
+                Catch ex As ArgumentException
+                    Return -1
+                End Try
+            End If
+            Graphs.Add(Pictures(path))
             GraphTransColors.Add(TransColor)
             Return Graphs.Count - 1
         End Function
@@ -213,10 +219,11 @@ Namespace DxLibDLL
             Return 0
         End Function
 
-        ' Only the invert filter is called: it changes the loaded image itself.
+        ' Only the invert filter is called: it changes the image of that handle itself.
         Public Shared Function GraphFilter(grHandle As Integer, filterType As Integer) As Integer
             If grHandle < 0 OrElse grHandle >= Graphs.Count OrElse filterType <> DX_GRAPH_FILTER_INVERT Then Return -1
-            Dim image As Bitmap = Graphs(grHandle)
+            Dim image As New Bitmap(Graphs(grHandle))
+            Graphs(grHandle) = image
             For py As Integer = 0 To image.Height - 1
                 For px As Integer = 0 To image.Width - 1
                     Dim c As Color = image.GetPixel(px, py)

@@ -1,0 +1,42 @@
+Public Class ContinueTests
+    Private Const ContinueScreen As Integer = &H2040, GameOverScreen As Integer = &H400000
+    Private Shared ReadOnly Left As New Rectangle(260, 180, 70, 18)
+
+    Private Shared Function CountLeft(shot As Bitmap) As Integer()
+        Return Enumerable.Range(Left.X, Left.Width).SelectMany(Function(x) Enumerable.Range(Left.Y, Left.Height).Select(Function(y) shot.GetPixel(x, y).ToArgb())).ToArray()
+    End Function
+
+    ' Job 7: HP at 3 or less opens the continue menu with the count left; YES spends one and plays
+    ' on, NO shows game over, Enter there returns to the title; with no continues left game over
+    ' comes at once.
+    <Fact>
+    Public Sub LowHpOffersTheContinuesLeftThenGameOver()
+        Using game As New Game("1,True,True,2,True,True,False,RePlay1.dat,TESTPLAYER")
+            game.Press("Return")
+            Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
+            game.Command("DEBUG?HP=3")
+            Threading.Thread.Sleep(1500)
+            Dim menu As Bitmap = game.Shot()
+            Assert.Equal(ContinueScreen, Game.Pixel(menu, 10, 10))
+            game.Press("Return")
+            Dim frames As Integer = game.Replay().Length
+            Assert.True(Game.WaitFor(Function() game.Replay().Length > frames + 30))
+            Threading.Thread.Sleep(2000)
+            game.Command("DEBUG?HP=3")
+            Threading.Thread.Sleep(1500)
+            Dim second As Bitmap = game.Shot()
+            Assert.Equal(ContinueScreen, Game.Pixel(second, 10, 10))
+            Assert.NotEqual(CountLeft(menu), CountLeft(second))
+            game.Press("s")
+            game.Press("Return")
+            Threading.Thread.Sleep(800)
+            Assert.Equal(GameOverScreen, Game.Pixel(game.Shot(), 10, 10))
+            ' Enter held on past the title starts the next game from it at once.
+            game.Press("Return", 500)
+            Assert.True(Game.WaitFor(Function() File.Exists(game.DataFile("RePlay2.dat")) AndAlso game.Replay("RePlay2.dat").Length > 30))
+            game.Command("DEBUG?CONT=0")
+            game.Command("DEBUG?HP=3")
+            Assert.True(Game.WaitFor(Function() Game.Pixel(game.Shot(), 10, 10) = GameOverScreen))
+        End Using
+    End Sub
+End Class
