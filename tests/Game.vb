@@ -55,10 +55,18 @@ Public NotInheritable Class Game
     ' Holds the keys (xdotool names, space-separated) down for a few frames, and lets go of them
     ' in the reverse order.
     Public Sub Press(keys As String, Optional milliseconds As Integer = 200)
-        Xdotool("keydown " & keys)
+        KeyDown(keys)
         Threading.Thread.Sleep(milliseconds)
-        Xdotool("keyup " & String.Join(" ", keys.Split(" "c).Reverse()))
+        KeyUp(keys)
         Threading.Thread.Sleep(100)
+    End Sub
+
+    Public Sub KeyDown(keys As String)
+        Xdotool("keydown " & keys)
+    End Sub
+
+    Public Sub KeyUp(keys As String)
+        Xdotool("keyup " & String.Join(" ", keys.Split(" "c).Reverse()))
     End Sub
 
     ' Types the text and Enter into the dialog that opens, and waits for that dialog to close.
