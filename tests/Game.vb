@@ -46,9 +46,7 @@ Public NotInheritable Class Game
             map(cell.Row - 1, cell.Column - 1) = cell.Enemy
         Next
         Dim lines As New List(Of String) From {columns.ToString()}
-        For row As Integer = 0 To 23
-            lines.Add(String.Join(".", Enumerable.Range(0, columns).Select(Function(column) map(row, column))))
-        Next
+        lines.AddRange(Enumerable.Range(0, 24).Select(Function(row) String.Join(".", Enumerable.Range(0, columns).Select(Function(column) map(row, column)))))
         File.WriteAllLines(DataFile("Map" & number & ".dat"), lines)
     End Sub
 

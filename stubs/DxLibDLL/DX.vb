@@ -2,10 +2,6 @@
 ' It holds only the members and constants that the game calls. It draws into one 640x480 window
 ' with Windows Forms and System.Drawing, reads the keyboard from that window's key events, and has
 ' no sound device: sounds are kept as playing, and nothing is heard.
-Imports System.Collections.Generic
-Imports System.Diagnostics
-Imports System.IO
-
 Namespace DxLibDLL
     Public Class DX
         Public Const [TRUE] As Integer = 1
