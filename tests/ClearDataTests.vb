@@ -11,11 +11,7 @@ Public Class ClearDataTests
     Public Sub ClearDataListsTheRecordsAndScrolls()
         Using game As New Game()
             EndingTests.ResumeSaved(game)
-            game.Press("Escape")
-            Threading.Thread.Sleep(800)
-            game.Press("s")
-            game.Press("Return")
-            Assert.True(game.Exited())
+            game.Quit(False)
             File.WriteAllLines(game.DataFile("CS.dat"), {"ALICE,1200,3,1,2026/12/01 10:00:00", "BOB,900,3,0,2026/12/02 11:00:00"})
             game.Start()
             For Each key As String In {"s", "s"}

@@ -12,8 +12,7 @@ Public Class ContinueTests
     <Fact>
     Public Sub LowHpOffersTheContinuesLeftThenGameOver()
         Using game As New Game("1,True,True,2,True,True,False,RePlay1.dat,TESTPLAYER")
-            game.Press("Return")
-            Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
+            game.NewGame()
             game.Command("DEBUG?HP=3")
             Threading.Thread.Sleep(1500)
             Dim menu As Bitmap = game.Shot()

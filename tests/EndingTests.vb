@@ -7,12 +7,8 @@ Public Class EndingTests
 
     ' Saves a run and resumes it from the title, so that the title shows the save-data rows.
     Friend Shared Sub ResumeSaved(game As Game)
-        game.Press("Return")
-        Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
-        game.Press("Escape")
-        Threading.Thread.Sleep(800)
-        game.Press("Return")
-        Assert.True(game.Exited())
+        game.NewGame()
+        game.Quit(True)
         game.Start()
         game.Press("s", 100)
         Threading.Thread.Sleep(300)

@@ -35,6 +35,21 @@ Public NotInheritable Class Game
         Threading.Thread.Sleep(1000)
     End Sub
 
+    ' Enter on the title, then the first frames of the stage in the replay.
+    Public Sub NewGame()
+        Press("Return")
+        Assert.True(WaitFor(Function() Replay().Length > 2), "no stage started")
+    End Sub
+
+    ' Escape in play, then YES (save) or NO on the save menu; either ends the program.
+    Public Sub Quit(save As Boolean)
+        Press("Escape")
+        Threading.Thread.Sleep(800)
+        If Not save Then Press("s")
+        Press("Return")
+        Assert.True(Exited(), "the program did not end")
+    End Sub
+
     Public Function DataFile(name As String) As String
         Return Path.Combine(Folder, "Data", name)
     End Function

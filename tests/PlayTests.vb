@@ -20,8 +20,7 @@ Public Class PlayTests
     Public Sub KeysMoveFireAndChangeThePattern()
         Using game As New Game()
             game.WriteMap(1, 300, (12, 3, 1))
-            game.Press("Return")
-            Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
+            game.NewGame()
             game.Press("z", 3000)
             Assert.Contains(game.Replay().Reverse().Take(20), Function(line) line.EndsWith(",-1"))
             Assert.Equal(0.0, game.LastFrame()(3))
@@ -46,10 +45,7 @@ Public Class PlayTests
             Threading.Thread.Sleep(300)
             Assert.Equal(0.0, game.LastFrame()(3))
 
-            game.Press("Escape")
-            Threading.Thread.Sleep(800)
-            game.Press("Return")
-            Assert.True(game.Exited())
+            game.Quit(True)
             Assert.Equal("100", game.Saved()("Score"))
         End Using
     End Sub

@@ -3,8 +3,7 @@ Public Class SaveTests
     <Fact>
     Public Sub SaveMenuReturnsOrEndsWithoutSaving()
         Using game As New Game()
-            game.Press("Return")
-            Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
+            game.NewGame()
             game.Press("Escape")
             Threading.Thread.Sleep(800)
             Assert.Equal(&H402000, Game.Pixel(game.Shot(), 10, 10))
@@ -12,11 +11,7 @@ Public Class SaveTests
             game.Press("Escape")
             Assert.True(Game.WaitFor(Function() game.Replay().Length > frames + 30))
 
-            game.Press("Escape")
-            Threading.Thread.Sleep(800)
-            game.Press("s")
-            game.Press("Return")
-            Assert.True(game.Exited())
+            game.Quit(False)
             Assert.Empty(game.Saved())
         End Using
     End Sub
@@ -27,13 +22,9 @@ Public Class SaveTests
     <Fact>
     Public Sub SavedRunResumesFromTheTitle()
         Using game As New Game()
-            game.Press("Return")
-            Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
+            game.NewGame()
             game.Press("Up", 300)
-            game.Press("Escape")
-            Threading.Thread.Sleep(800)
-            game.Press("Return")
-            Assert.True(game.Exited())
+            game.Quit(True)
             Dim saved = game.Saved()
             Assert.Equal("True", saved("OKSAVEDATA"))
             Assert.NotEqual("210", saved("PY"))

@@ -15,8 +15,7 @@ Public Class StageTests
     <Fact>
     Public Sub StageLoadsItsMapAndTheNextStageFollows()
         Using game As New Game()
-            game.Press("Return")
-            Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
+            game.NewGame()
             Assert.False(game.DialogOpen())
             Dim stage1 As Integer() = Label(game.Shot())
             Assert.Contains(Color.White.ToArgb(), stage1)

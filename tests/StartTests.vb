@@ -4,8 +4,7 @@ Public Class StartTests
     Public Sub NewGameRecordsAReplayLineEachFrame()
         Using game As New Game()
             Assert.Empty(game.Replay())
-            game.Press("Return")
-            Assert.True(Game.WaitFor(Function() game.Replay().Length > 2))
+            game.NewGame()
             Dim first As Integer = game.Replay().Length
             Threading.Thread.Sleep(2000)
             Assert.InRange(game.Replay().Length - first, 60, 130)
