@@ -37,7 +37,7 @@ Public Class ClearDataTests
             Assert.True(Game.Shows(empty, header, Function(c) c.ToArgb() = Color.White.ToArgb()))
             Assert.False(Game.Shows(empty, New Rectangle(0, 40, 640, 440), Function(c) c.ToArgb() = Color.White.ToArgb()))
             game.Press("Return", 100)
-            Assert.True(Game.WaitFor(Function() Game.Pixel(game.Shot(), 10, 10) = &H80))
+            Assert.True(Game.WaitFor(Function() game.Screen() = &H80))
         End Using
     End Sub
 End Class

@@ -29,13 +29,13 @@ Public Class ContinueTests
             game.Press("s")
             game.Press("Return")
             Threading.Thread.Sleep(800)
-            Assert.Equal(GameOverScreen, Game.Pixel(game.Shot(), 10, 10))
+            Assert.Equal(GameOverScreen, game.Screen())
             ' Enter held on past the title starts the next game from it at once.
             game.Press("Return", 500)
             Assert.True(Game.WaitFor(Function() File.Exists(game.DataFile("RePlay2.dat")) AndAlso game.Replay("RePlay2.dat").Length > 30))
             game.Command("DEBUG?CONT=0")
             game.Command("DEBUG?HP=3")
-            Assert.True(Game.WaitFor(Function() Game.Pixel(game.Shot(), 10, 10) = GameOverScreen))
+            Assert.True(Game.WaitFor(Function() game.Screen() = GameOverScreen))
         End Using
     End Sub
 End Class

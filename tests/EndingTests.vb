@@ -1,10 +1,6 @@
 Public Class EndingTests
     Private Const EndingScreen As Integer = &H400040, LastScreen As Integer = &H3040, HappiScreen As Integer = &H404000, TitleScreen As Integer = &H80
 
-    Private Shared Function Screen(game As Game) As Integer
-        Return Game.Pixel(game.Shot(), 10, 10)
-    End Function
-
     ' Saves a run and resumes it from the title, so that the title shows the save-data rows.
     Friend Shared Sub ResumeSaved(game As Game)
         game.NewGame()
@@ -20,10 +16,10 @@ Public Class EndingTests
     Friend Shared Sub ClearLastStage(game As Game, lastStage As Integer)
         game.Command("DEBUG?MAPNUM=" & lastStage)
         game.Command("DEBUG?MAPRELOAD")
-        Assert.True(Game.WaitFor(Function() Screen(game) = EndingScreen), "no ending picture")
+        Assert.True(Game.WaitFor(Function() game.Screen() = EndingScreen), "no ending picture")
         Threading.Thread.Sleep(1200)
         game.Press("Return")
-        Assert.True(Game.WaitFor(Function() Screen(game) = LastScreen), "no last picture")
+        Assert.True(Game.WaitFor(Function() game.Screen() = LastScreen), "no last picture")
         game.Press("Return")
         Threading.Thread.Sleep(1200)
         game.Press("Return")
@@ -37,13 +33,13 @@ Public Class EndingTests
         Using game As New Game()
             ResumeSaved(game)
             ClearLastStage(game, 8)
-            Assert.True(Game.WaitFor(Function() Screen(game) = HappiScreen), "no Happi screen")
+            Assert.True(Game.WaitFor(Function() game.Screen() = HappiScreen), "no Happi screen")
             Dim record As String() = File.ReadAllLines(game.DataFile("CS.dat")).Single().Split(","c)
             Assert.Equal({"TESTPLAYER", "3", "3"}, {record(0), record(2), record(3)})
             Assert.Equal(5, record.Length)
 
             game.Press("Return")
-            Assert.True(Game.WaitFor(Function() Screen(game) = TitleScreen), "no title")
+            Assert.True(Game.WaitFor(Function() game.Screen() = TitleScreen), "no title")
             Assert.Equal("True", game.Saved()("HappiOK"))
             Assert.True(Game.Shows(game.Shot(), New Rectangle(255, 437, 100, 16), Function(c) c.ToArgb() = Color.White.ToArgb()))
         End Using
@@ -58,7 +54,7 @@ Public Class EndingTests
             ClearLastStage(game, 8)
             Threading.Thread.Sleep(1000)
             game.Press("Return")
-            Assert.True(Game.WaitFor(Function() Screen(game) = TitleScreen), "no title")
+            Assert.True(Game.WaitFor(Function() game.Screen() = TitleScreen), "no title")
             game.WriteMap(1, 300, (2, 2, 21))
             For Each key As String In {"w", "w", "w", "s", "s", "s"}
                 game.Press(key, 100)

@@ -112,6 +112,11 @@ Public NotInheritable Class Game
         Return False
     End Function
 
+    ' Which full-screen picture is shown: each placeholder is one colour, read at (10, 10).
+    Public Function Screen() As Integer
+        Return Pixel(Shot(), 10, 10)
+    End Function
+
     Public Shared Function Pixel(shot As Bitmap, x As Integer, y As Integer) As Integer
         Return shot.GetPixel(x, y).ToArgb() And &HFFFFFF
     End Function

@@ -6,7 +6,7 @@ Public Class SaveTests
             game.NewGame()
             game.Press("Escape")
             Threading.Thread.Sleep(800)
-            Assert.Equal(&H402000, Game.Pixel(game.Shot(), 10, 10))
+            Assert.Equal(&H402000, game.Screen())
             Dim frames As Integer = game.Replay().Length
             game.Press("Escape")
             Assert.True(Game.WaitFor(Function() game.Replay().Length > frames + 30))

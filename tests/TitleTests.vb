@@ -15,7 +15,7 @@ Public Class TitleTests
             Assert.True(Game.Shows(shot, Cursor, Function(c) c.ToArgb() = Color.Black.ToArgb()))
 
             game.Press("F7")
-            Assert.Equal(&H80, Game.Pixel(game.Shot(), 10, 10))
+            Assert.Equal(&H80, game.Screen())
             game.Press("Escape")
             Assert.True(game.Exited())
         End Using
