@@ -2,10 +2,6 @@ Public Class ContinueTests
     Private Const ContinueScreen As Integer = &H2040, GameOverScreen As Integer = &H400000
     Private Shared ReadOnly Left As New Rectangle(260, 180, 70, 18)
 
-    Private Shared Function CountLeft(shot As Bitmap) As Integer()
-        Return Enumerable.Range(Left.X, Left.Width).SelectMany(Function(x) Enumerable.Range(Left.Y, Left.Height).Select(Function(y) shot.GetPixel(x, y).ToArgb())).ToArray()
-    End Function
-
     ' Job 7: HP at 3 or less opens the continue menu with the count left; YES spends one and plays
     ' on, NO shows game over, Enter there returns to the title; with no continues left game over
     ' comes at once.
@@ -25,7 +21,7 @@ Public Class ContinueTests
             Threading.Thread.Sleep(1500)
             Dim second As Bitmap = game.Shot()
             Assert.Equal(ContinueScreen, Game.Pixel(second, 10, 10))
-            Assert.NotEqual(CountLeft(menu), CountLeft(second))
+            Assert.NotEqual(Game.Pixels(menu, Left), Game.Pixels(second, Left))
             game.Press("s")
             game.Press("Return")
             Threading.Thread.Sleep(800)

@@ -112,6 +112,11 @@ Public NotInheritable Class Game
         Return False
     End Function
 
+    ' The pixels of the shot inside the rectangle, column by column.
+    Public Shared Function Pixels(shot As Bitmap, area As Rectangle) As Integer()
+        Return Enumerable.Range(area.X, area.Width).SelectMany(Function(x) Enumerable.Range(area.Y, area.Height).Select(Function(y) shot.GetPixel(x, y).ToArgb())).ToArray()
+    End Function
+
     ' Which full-screen picture is shown: each placeholder is one colour, read at (10, 10).
     Public Function Screen() As Integer
         Return Pixel(Shot(), 10, 10)

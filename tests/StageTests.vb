@@ -1,14 +1,6 @@
 Public Class StageTests
     ' The stage label "StageN" is drawn at (0, 50) for the first frames of a stage.
-    Private Shared Function Label(shot As Bitmap) As Integer()
-        Dim pixels As New List(Of Integer)
-        For y As Integer = 50 To 70
-            For x As Integer = 0 To 70
-                pixels.Add(shot.GetPixel(x, y).ToArgb())
-            Next
-        Next
-        Return pixels.ToArray()
-    End Function
+    Private Shared ReadOnly Label As New Rectangle(0, 50, 71, 21)
 
     ' Job 4: stage 1 plays Data\Map1.dat with no fallback message box, and when it ends
     ' (DEBUG?MAPRELOAD) stage 2 follows with its own map and label.
@@ -17,13 +9,13 @@ Public Class StageTests
         Using game As New Game()
             game.NewGame()
             Assert.False(game.DialogOpen())
-            Dim stage1 As Integer() = Label(game.Shot())
+            Dim stage1 As Integer() = Game.Pixels(game.Shot(), Label)
             Assert.Contains(Color.White.ToArgb(), stage1)
 
             game.Command("DEBUG?MAPRELOAD")
             Assert.True(Game.WaitFor(Function() game.Replay().SkipWhile(Function(l) l <> "MAPRELOAD").Count() > 2))
             Assert.False(game.DialogOpen())
-            Dim stage2 As Integer() = Label(game.Shot())
+            Dim stage2 As Integer() = Game.Pixels(game.Shot(), Label)
             Assert.Contains(Color.White.ToArgb(), stage2)
             Assert.NotEqual(stage1, stage2)
         End Using
