@@ -522,6 +522,7 @@ reck:
                                 End If
                             Loop
 
+                            Thread.Sleep(500)
                             GoTo start
                         End If
                     End Using
@@ -3335,6 +3336,7 @@ reck:
                                         If DX.CheckHitKey(DX.KEY_INPUT_RETURN) = 1 Then
                                             ' Enter restarts through start. Closing the window
                                             ' leaves the wait loop and ends the program.
+                                            Thread.Sleep(500)
                                             GoTo start
                                         End If
                                         If DX.ProcessMessage() = -1 Then
@@ -3352,6 +3354,7 @@ reck:
                         DX.ScreenFlip()
                         Do Until False
                             If DX.CheckHitKey(DX.KEY_INPUT_RETURN) = 1 Then
+                                Thread.Sleep(500)
                                 GoTo start
                             End If
                             If DX.ProcessMessage() = -1 Then

@@ -26,12 +26,18 @@ Public Class ContinueTests
             game.Press("Return")
             Threading.Thread.Sleep(800)
             Assert.Equal(GameOverScreen, game.Screen())
-            ' Enter held on past the title starts the next game from it at once.
-            game.Press("Return", 500)
-            Assert.True(Game.WaitFor(Function() File.Exists(game.DataFile("RePlay2.dat")) AndAlso game.Replay("RePlay2.dat").Length > 30))
+            ' A short Enter on game over brings back the title, and Enter there starts the next game.
+            game.Press("Return", 100)
+            Assert.True(Game.WaitFor(AddressOf game.OnTitle), "no title after game over")
+            Assert.Empty(game.Replay("RePlay2.dat"))
+            game.Press("Return")
+            Assert.True(Game.WaitFor(Function() game.Replay("RePlay2.dat").Length > 30))
             game.Command("DEBUG?CONT=0")
             game.Command("DEBUG?HP=3")
             Assert.True(Game.WaitFor(Function() game.Screen() = GameOverScreen))
+            game.Press("Return", 100)
+            Assert.True(Game.WaitFor(AddressOf game.OnTitle), "no title after game over with no continues left")
+            Assert.Empty(game.Replay("RePlay3.dat"))
         End Using
     End Sub
 End Class

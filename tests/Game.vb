@@ -122,6 +122,12 @@ Public NotInheritable Class Game
         Return Pixel(Shot(), 10, 10)
     End Function
 
+    ' Whether the title picture is shown with the menu's cursor drawn on it.
+    Public Function OnTitle() As Boolean
+        Dim shot As Bitmap = Me.Shot()
+        Return Pixel(shot, 10, 10) = &H80 AndAlso Shows(shot, New Rectangle(235, 400, 16, 18), Function(c) c.ToArgb() = Color.White.ToArgb())
+    End Function
+
     Public Shared Function Pixel(shot As Bitmap, x As Integer, y As Integer) As Integer
         Return shot.GetPixel(x, y).ToArgb() And &HFFFFFF
     End Function

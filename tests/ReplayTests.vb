@@ -56,9 +56,11 @@ Public Class ReplayTests
             Assert.True(Game.WaitFor(Function() Ended(game.Shot())), "no closing message")
             game.KeyUp("s")
             Assert.InRange(clock.Elapsed.TotalSeconds, 0, 5.5)
-            ' Enter goes back through the title, which sees the key still down and starts the
-            ' playback over from the recorded start.
+            ' A short Enter brings back the title, and Enter there starts the playback over from
+            ' the recorded start.
             game.Press("Return", 100)
+            Assert.True(Game.WaitFor(AddressOf game.OnTitle), "no title after the playback")
+            game.Press("Return")
             Assert.True(Game.WaitFor(Function() Not Ended(game.Shot()) AndAlso Game.Shows(game.Shot(), New Rectangle(52, 210, 40, 16), Function(c) c.R = 255 AndAlso c.G = 0 AndAlso c.B = 0)), "the playback did not start over")
         End Using
     End Sub
