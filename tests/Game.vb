@@ -4,6 +4,8 @@ Public NotInheritable Class Game
     Implements IDisposable
 
     Public Const Settings As String = "1,True,True,3,True,True,False,RePlay1.dat,TESTPLAYER"
+    ' Where the title menu's cursor is drawn.
+    Public Shared ReadOnly TitleCursor As New Rectangle(235, 400, 16, 18)
     Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ocha-" & Guid.NewGuid().ToString("N"))
     Private Process As Process
@@ -125,7 +127,7 @@ Public NotInheritable Class Game
     ' Whether the title picture is shown with the menu's cursor drawn on it.
     Public Function OnTitle() As Boolean
         Dim shot As Bitmap = Me.Shot()
-        Return Pixel(shot, 10, 10) = &H80 AndAlso Shows(shot, New Rectangle(235, 400, 16, 18), Function(c) c.ToArgb() = Color.White.ToArgb())
+        Return Pixel(shot, 10, 10) = &H80 AndAlso Shows(shot, TitleCursor, Function(c) c.ToArgb() = Color.White.ToArgb())
     End Function
 
     Public Shared Function Pixel(shot As Bitmap, x As Integer, y As Integer) As Integer

@@ -1,18 +1,14 @@
 Public Class TitleTests
-    Private Shared ReadOnly Cursor As New Rectangle(235, 400, 16, 18)
-
     ' Job 1: F7 inverts the title picture and turns the menu text black; Escape ends the program.
     <Fact>
     Public Sub F7InvertsTheTitleAndEscapeEnds()
         Using game As New Game()
-            Dim shot As Bitmap = game.Shot()
-            Assert.Equal(&H80, Game.Pixel(shot, 10, 10))
-            Assert.True(Game.Shows(shot, Cursor, Function(c) c.ToArgb() = Color.White.ToArgb()))
+            Assert.True(game.OnTitle())
 
             game.Press("F7")
-            shot = game.Shot()
+            Dim shot As Bitmap = game.Shot()
             Assert.Equal(&HFFFF7F, Game.Pixel(shot, 10, 10))
-            Assert.True(Game.Shows(shot, Cursor, Function(c) c.ToArgb() = Color.Black.ToArgb()))
+            Assert.True(Game.Shows(shot, Game.TitleCursor, Function(c) c.ToArgb() = Color.Black.ToArgb()))
 
             game.Press("F7")
             Assert.Equal(&H80, game.Screen())
