@@ -28,13 +28,13 @@ start:
             Exit Sub    ' DXライブラリの初期化に失敗また初期化が行なえないときに、すぐ終了する
         End If
 
-        ' Stops any BGM left playing by the previous pass before its handle variable is replaced.
-        DX.StopSoundMem(B12)
-        DX.StopSoundMem(B34)
-        DX.StopSoundMem(B56)
-        DX.StopSoundMem(B78)
-        DX.StopSoundMem(Bend)
-        DX.StopSoundMem(BDANMA)
+        ' Stops and frees the BGM of the previous pass before its handle variable is replaced.
+        DX.DeleteSoundMem(B12)
+        DX.DeleteSoundMem(B34)
+        DX.DeleteSoundMem(B56)
+        DX.DeleteSoundMem(B78)
+        DX.DeleteSoundMem(Bend)
+        DX.DeleteSoundMem(BDANMA)
         B12 = DX.LoadSoundMem("BGM\12.mp3")
         B34 = DX.LoadSoundMem("BGM\34.mp3")
         B56 = DX.LoadSoundMem("BGM\56.mp3")
@@ -96,6 +96,7 @@ start:
         Dim SaikaiFlag As Boolean = True
         Dim SaikaiChangeColor As Boolean = False
         Dim SaikaiColor As UInteger = DX.GetColor(255, 255, 255)
+        DX.DeleteGraph(Title)
         Title = DX.LoadGraph("Aka\title.png")
         ' The title loop has no frame wait of its own. The sleeps after a key press stop one held
         ' press from moving the cursor several rows, because CheckHitKey reports the held state on
@@ -282,6 +283,11 @@ start:
             ' MAPNUMS is raised before the map file and BGM are chosen. That is why the resume at
             ' 144 stores one less.
             MAPNUMS += 1
+            ' In Happi mode stage 9 is skipped. This runs before the BGM Select, so stage 10
+            ' plays its own track.
+            If Happi And MAPNUMS = 9 Then
+                MAPNUMS = 10
+            End If
             ' The track changes only at stages 1, 3, 5, 7, 9, 10 and 11, so even stages keep the
             ' previous track.
             Select Case MAPNUMS
@@ -314,12 +320,6 @@ start:
                     DX.StopSoundMem(Bend)
                     DX.PlaySoundMem(BDANMA, DX.DX_PLAYTYPE_LOOP, DX.TRUE)
             End Select
-
-            ' In Happi mode stage 9 is skipped. This runs after the BGM Select, so the track
-            ' picked for 9 is what plays on stage 10.
-            If Happi And MAPNUMS = 9 Then
-                MAPNUMS = 10
-            End If
             ' A normal run ends after stage 8, when MAPNUMS reaches 9. Happi mode ends after stage
             ' 10, when it reaches 11.
             If MAPNUMS = 9 Or (Happi And MAPNUMS = 11) Then
@@ -330,6 +330,10 @@ start:
                 DX.ScreenFlip()
                 System.Threading.Thread.Sleep(1000)
                 Do Until DX.CheckHitKey(DX.KEY_INPUT_RETURN)
+                    If DX.ProcessMessage() = -1 Then
+                        DX.DxLib_End()
+                        End
+                    End If
                 Loop
                 Thread.Sleep(500)
                 Dim Last As Integer = DX.LoadGraph("Aka\Last.png")
@@ -358,6 +362,8 @@ start:
                     End If
                 Loop
                 Thread.Sleep(500)
+                DX.DeleteGraph(Ending)
+                DX.DeleteGraph(Last)
                 DX.SetBackgroundColor(0, 0, 0)
 
                 ' Appends one comma-separated clear record: name, score, starting continues,
@@ -816,15 +822,19 @@ reck:
                         KuzuSco = -300
                     End If
                     If KuzuSco = 490 Or KuzuSco = 400 Or KuzuSco = 300 Or KuzuSco = 200 Or KuzuSco = 100 Then
+                        DX.DeleteGraph(Aka)
                         Aka = DX.LoadGraph("Aka\18.png")
                     End If
                     If KuzuSco = 470 Or KuzuSco = 375 Or KuzuSco = 275 Or KuzuSco = 175 Or KuzuSco = 75 Then
+                        DX.DeleteGraph(Aka)
                         Aka = DX.LoadGraph("Aka\8.png")
                     End If
                     If KuzuSco = 450 Or KuzuSco = 350 Or KuzuSco = 250 Or KuzuSco = 150 Or KuzuSco = 50 Then
+                        DX.DeleteGraph(Aka)
                         Aka = DX.LoadGraph("Aka\19.png")
                     End If
                     If KuzuSco = 425 Or KuzuSco = 325 Or KuzuSco = 225 Or KuzuSco = 125 Or KuzuSco = 25 Then
+                        DX.DeleteGraph(Aka)
                         Aka = DX.LoadGraph("Aka\17.png")
                     End If
                     If KuzuSco = 10 Then
@@ -1164,10 +1174,11 @@ reck:
                                     EBom(Hrxx) = False
                                 End If
                             End If
-                            If (EnemyNum(Hrx) <> 28 And EnemyNum(Hrx) <> 30) Or EnemyNum(Hrx) <> 32 Then
-                                ' EnemyNum 11 takes no damage here. It is handled only by the
-                                ' larger box at 1024.
-                                If Bx(Hrxx) - 10 <= Ex(Hrx) And Bx(Hrxx) + 20 >= Ex(Hrx) And By(Hrxx) - 10 <= Ey(Hrx) And By(Hrxx) + 20 >= Ey(Hrx) And EnemyNum(Hrx) <> 11 Then
+                            If EnemyNum(Hrx) <> 28 And EnemyNum(Hrx) <> 30 Then
+                                ' The numbers 11, 18, 23, 32 and 42 take no damage here. They are
+                                ' handled only by their larger boxes below, which start their
+                                ' defeat sequences.
+                                If Bx(Hrxx) - 10 <= Ex(Hrx) And Bx(Hrxx) + 20 >= Ex(Hrx) And By(Hrxx) - 10 <= Ey(Hrx) And By(Hrxx) + 20 >= Ey(Hrx) And EnemyNum(Hrx) <> 11 And EnemyNum(Hrx) <> 18 And EnemyNum(Hrx) <> 23 And EnemyNum(Hrx) <> 32 And EnemyNum(Hrx) <> 42 Then
                                     Qu2(Bx(Hrxx) - 10, By(Hrxx) - 10, Bx(Hrxx) + 20, By(Hrxx) + 20)
 
                                     ' A shot does not damage EnemyNum 99. It sets Es to -5, so
@@ -2070,6 +2081,7 @@ reck:
                                             If Eb(Hrx) > 400 Then
                                                 Select Case KuzuWz
                                                     Case 1
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\6.png")
                                                         If KuzuSl > 10 Then
                                                             KuzuNum += 20
@@ -2141,6 +2153,7 @@ reck:
                                                         End If
                                                         KuzuSl2 = Nothing
                                                     Case 2
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\3.png")
                                                         If KuzuSl > 20 Then
                                                             KuzuNum += 50
@@ -2198,6 +2211,7 @@ reck:
                                                             KuzuSl2 = Nothing
                                                         End If
                                                     Case 3
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\5.png")
                                                         If KuzuSl > 80 Then
                                                             KuzuNum2 = Nothing
@@ -2253,6 +2267,7 @@ reck:
                                                             End If
                                                         End If
                                                     Case 4
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\4.png")
                                                         KuzuNum += KuzuP
                                                         KuzuNum2 += KuzuP2
@@ -2308,6 +2323,7 @@ reck:
                                             If Eb(Hrx) <= 400 And Eb(Hrx) > 200 Then
                                                 Select Case KuzuWz
                                                     Case 1
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\9.png")
                                                         ' -9876 in KuzuNum2 marks that the pair of EnemyNum
                                                         ' 30 has been spawned for this attack. Attacks that
@@ -2401,6 +2417,7 @@ reck:
                                                             KuzuWz = Int(Rnd() * 4) + 1
                                                         End If
                                                     Case 2
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\10.png")
                                                         For Bset As Integer = 1 To Hr
                                                             If EBall(Bset) = False Then
@@ -2463,6 +2480,7 @@ reck:
                                                             KuzuWz = Int(Rnd() * 4) + 1
                                                         End If
                                                     Case 3
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\11.png")
                                                         KuzuWz2 += 1
                                                         If KuzuWz2 = 1 Then
@@ -2500,6 +2518,7 @@ reck:
                                                             KuzuWz = Int(Rnd() * 4) + 1
                                                         End If
                                                     Case 4
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\12.png")
                                                         KuzuWz2 += 1
                                                         If KuzuWz2 = 1 Then
@@ -2551,6 +2570,7 @@ reck:
                                             If Eb(Hrx) <= 200 Then
                                                 Select Case KuzuWz
                                                     Case 1
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\13.png")
                                                         If KuzuSl > 40 Then
                                                             KuzuSl = Nothing
@@ -2622,6 +2642,7 @@ reck:
                                                             KuzuWz = Int(Rnd() * 4) + 1
                                                         End If
                                                     Case 2
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\14.png")
                                                         If KuzuSl > 15 Then
                                                             If KuzuBo Then
@@ -2669,6 +2690,7 @@ reck:
                                                             KuzuWz = Int(Rnd() * 4) + 1
                                                         End If
                                                     Case 3
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\15.png")
                                                         If KuzuSl > 10 Then
                                                             KuzuSl = Nothing
@@ -2733,6 +2755,7 @@ reck:
                                                             KuzuWz = Int(Rnd() * 4) + 1
                                                         End If
                                                     Case 4
+                                                        DX.DeleteGraph(Aka)
                                                         Aka = DX.LoadGraph("Aka\16.png")
                                                         ' The emitter point bounces within 0 to 640 by 0 to
                                                         ' 460. This phase raises a step of ±1 to ±3.
@@ -2838,6 +2861,7 @@ reck:
                                             End If
                                             If Ex(Hrx) > 650 Then
                                                 KuzuX = True
+                                                DX.DeleteGraph(Aka)
                                                 Aka = DX.LoadGraph("Aka\1.png")
                                             End If
                                             If Ex(Hrx) = 500 Then
@@ -2850,12 +2874,15 @@ reck:
                                         ' At 0, NTR ends and EnemyNum 43 slots are removed.
                                         If NTRNum <> Nothing Then
                                             If NTRNum < 400 And NTRNum > 300 Then
+                                                DX.DeleteGraph(Aka)
                                                 Aka = DX.LoadGraph("Aka\2.png")
                                             End If
                                             If NTRNum < 300 And NTRNum > 250 Then
+                                                DX.DeleteGraph(Aka)
                                                 Aka = DX.LoadGraph("Aka\8.png")
                                             End If
                                             If NTRNum < 250 And NTRNum > Nothing Then
+                                                DX.DeleteGraph(Aka)
                                                 Aka = DX.LoadGraph("Aka\7.png")
                                             End If
                                             NTRNum -= 1
@@ -3158,9 +3185,10 @@ reck:
                     ' again at once.
                     Thread.Sleep(500)
                     Dim Bl As Boolean = True
+                    Dim WhatSave As Integer = DX.LoadGraph("Aka\WhatSave.png")
                     Do Until False
                         DX.ClearDrawScreen()
-                        DX.DrawGraph(0, 0, DX.LoadGraph("Aka\WhatSave.png"), 0)
+                        DX.DrawGraph(0, 0, WhatSave, 0)
                         If Bl Then
                             DX.DrawString(270, 300, "●YES" & vbCrLf & "　NO", DX.GetColor(255, 255, 255))
                         Else
@@ -3202,6 +3230,7 @@ reck:
                             End If
                         End If
                     Loop
+                    DX.DeleteGraph(WhatSave)
                 End If
                 '終了処理
                 If DX.ProcessMessage() = -1 Then
@@ -3291,9 +3320,10 @@ reck:
                         Dim ContYes As Boolean = True
                         DX.ClearDrawScreen()
                         Threading.Thread.Sleep(1000)
+                        Dim ContinueGraph As Integer = DX.LoadGraph("Aka\Continue.png")
                         Do Until False
                             DX.ClearDrawScreen()
-                            DX.DrawGraph(0, 0, DX.LoadGraph("Aka\Continue.png"), 0)
+                            DX.DrawGraph(0, 0, ContinueGraph, 0)
                             DX.DrawString(260, 180, "残り" & Cont & "回", DX.GetColor(255, 255, 255))
                             If ContYes Then
                                 DX.DrawString(270, 300, "●YES" & vbCrLf & "　NO", DX.GetColor(255, 255, 255))
@@ -3328,6 +3358,7 @@ reck:
                                     Star = Timer
                                     Exit Do
                                 Else
+                                    DX.DeleteGraph(ContinueGraph)
                                     Threading.Thread.Sleep(500)
                                     DX.ClearDrawScreen()
                                     DX.DrawGraph(0, 0, DX.LoadGraph("Aka\gameover.png"), 0)
@@ -3348,6 +3379,7 @@ reck:
                                 End If
                             End If
                         Loop
+                        DX.DeleteGraph(ContinueGraph)
                     Else
                         DX.ClearDrawScreen()
                         DX.DrawGraph(0, 0, DX.LoadGraph("Aka\gameover.png"), 0)

@@ -242,7 +242,7 @@ Partial Module Main
                             EBomCoundDown(k) = -10
                             Eb(k) = 40
                             Eg(k) = "┣o(･ω･｡)ｶﾞｰﾄﾞ!!"
-                            Eh(k) = 30
+                            Eh(k) = 30 * 4
                             Es(k) = 0 : Esy(k) = 3
                             Ex(k) = 400 : Ey(k) = j * 20
                             Enemy(k) = True
@@ -451,12 +451,14 @@ Partial Module Main
                         Ey(j) -= 5
                     End If
                 Next
+                Enemy(i) = False
             Case 39
                 For j = 1 To Hr
                     If EnemyNum(j) = 30 Then
                         Ey(j) += 5
                     End If
                 Next
+                Enemy(i) = False
             Case 40
                 For j = 1 To Hr
                     If EnemyNum(j) = 30 Then
@@ -465,6 +467,7 @@ Partial Module Main
                     End If
                 Next
                 E30X = True
+                Enemy(i) = False
             Case 41
                 For j = 1 To Hr
                     If EnemyNum(j) = 30 Then
@@ -475,6 +478,7 @@ Partial Module Main
                         End If
                     End If
                 Next
+                Enemy(i) = False
             Case 42
                 EScore(i) = 80000
                 Eb(i) = 600
@@ -498,6 +502,7 @@ Partial Module Main
                 KuzuWz = 1
                 KuzuP = 1
                 KuzuP2 = -1
+                DeleteGraph(Aka)
                 Aka = LoadGraph("Aka\1.png")
             Case Else
                 Eb(i) = 1 '不明

@@ -49,4 +49,19 @@ Public Class PlayTests
             Assert.Equal("100", game.Saved()("Score"))
         End Using
     End Sub
+
+    ' Shots pass through a 30, which only the stage's commands move and remove: it stays at x 599
+    ' under a stream of piercing pattern 2 shots.
+    <Fact>
+    Public Sub ShotsDoNotHurtA30()
+        Using game As New Game()
+            game.WriteMap(1, 300, (12, 2, 30))
+            game.NewGame()
+            game.Command("DEBUG?HP=100000")
+            Pattern(game, "k")
+            Pattern(game, "k")
+            game.Press("z", 5000)
+            Assert.True(Game.Shows(game.Shot(), New Rectangle(610, 220, 30, 18), Function(c) c.ToArgb() = Color.White.ToArgb()), "the 30 was shot down")
+        End Using
+    End Sub
 End Class

@@ -21,6 +21,19 @@ Public Class StageTests
         End Using
     End Sub
 
+    ' A command cell (38 here, which moves the 30s) leaves no enemy in the slot it takes: the
+    ' slot of the killed 1 does not bring that enemy back, so its score is counted once.
+    <Fact>
+    Public Sub CommandCellsLeaveNoEnemyBehind()
+        Using game As New Game()
+            game.WriteMap(1, 300, (12, 3, 1), (12, 20, 38))
+            game.NewGame()
+            game.Press("z", 9000)
+            game.Quit(True)
+            Assert.Equal("100", game.Saved()("Score"))
+        End Using
+    End Sub
+
     ' Job 16: a broken map file brings the message box, then a random map that still plays.
     <Fact>
     Public Sub BrokenMapFallsBackToARandomMap()

@@ -51,8 +51,9 @@ Namespace DxLibDLL
         Private Shared ReadOnly TextFont As New Font(FontFamily.GenericSansSerif, 16, GraphicsUnit.Pixel)
         Private Shared Background As Color = Color.Black
         Private Shared TransColor As Color = Color.Black
-        Private Shared ReadOnly Graphs As New List(Of Bitmap)
-        Private Shared ReadOnly GraphTransColors As New List(Of Color)
+        ' Handle 0 is never given out: the game's handle variables hold 0 before their first load.
+        Private Shared ReadOnly Graphs As New List(Of Bitmap) From {Nothing}
+        Private Shared ReadOnly GraphTransColors As New List(Of Color) From {Color.Black}
         Private Shared ReadOnly Pictures As New Dictionary(Of String, Bitmap)
         Private Shared ReadOnly Held As New HashSet(Of Integer)
         Private Shared ReadOnly Sounds As New List(Of String)
@@ -195,13 +196,26 @@ Namespace DxLibDLL
                     Return -1
                 End Try
             End If
-            Graphs.Add(Pictures(path))
-            GraphTransColors.Add(TransColor)
-            Return Graphs.Count - 1
+            Dim handle As Integer = Graphs.IndexOf(Nothing, 1)
+            If handle < 0 Then
+                handle = Graphs.Count
+                Graphs.Add(Nothing)
+                GraphTransColors.Add(TransColor)
+            End If
+            Graphs(handle) = Pictures(path)
+            GraphTransColors(handle) = TransColor
+            Return handle
+        End Function
+
+        ' Frees the handle; a later LoadGraph gives its number out again.
+        Public Shared Function DeleteGraph(grHandle As Integer) As Integer
+            If Not IsGraph(grHandle) Then Return -1
+            Graphs(grHandle) = Nothing
+            Return 0
         End Function
 
         Public Shared Function DrawGraph(x As Integer, y As Integer, grHandle As Integer, transFlag As Integer) As Integer
-            If grHandle < 0 OrElse grHandle >= Graphs.Count Then Return -1
+            If Not IsGraph(grHandle) Then Return -1
             Dim image As Bitmap = Graphs(grHandle)
             If transFlag = [FALSE] Then
                 BackGraphics.DrawImageUnscaled(image, x, y)
@@ -217,7 +231,7 @@ Namespace DxLibDLL
 
         ' Only the invert filter is called: it changes the image of that handle itself.
         Public Shared Function GraphFilter(grHandle As Integer, filterType As Integer) As Integer
-            If grHandle < 0 OrElse grHandle >= Graphs.Count OrElse filterType <> DX_GRAPH_FILTER_INVERT Then Return -1
+            If Not IsGraph(grHandle) OrElse filterType <> DX_GRAPH_FILTER_INVERT Then Return -1
             Dim image As New Bitmap(Graphs(grHandle))
             Graphs(grHandle) = image
             For py As Integer = 0 To image.Height - 1
@@ -243,8 +257,16 @@ Namespace DxLibDLL
         End Function
 
         Public Shared Function PlaySoundMem(soundHandle As Integer, playType As Integer, topPositionFlag As Integer) As Integer
-            If soundHandle < 0 OrElse soundHandle >= Sounds.Count Then Return -1
+            If soundHandle < 0 OrElse soundHandle >= Sounds.Count OrElse Sounds(soundHandle) Is Nothing Then Return -1
             Playing.Add(soundHandle)
+            Return 0
+        End Function
+
+        ' Stops the sound and frees its handle.
+        Public Shared Function DeleteSoundMem(soundHandle As Integer) As Integer
+            If soundHandle < 0 OrElse soundHandle >= Sounds.Count OrElse Sounds(soundHandle) Is Nothing Then Return -1
+            Playing.Remove(soundHandle)
+            Sounds(soundHandle) = Nothing
             Return 0
         End Function
 
@@ -255,6 +277,10 @@ Namespace DxLibDLL
         ' Plays a file once without a handle; with no sound device there is nothing to keep.
         Public Shared Function PlaySoundDX(fileName As String, playType As Integer) As Integer
             Return If(File.Exists(LocalPath(fileName)), 0, -1)
+        End Function
+
+        Private Shared Function IsGraph(grHandle As Integer) As Boolean
+            Return grHandle > 0 AndAlso grHandle < Graphs.Count AndAlso Graphs(grHandle) IsNot Nothing
         End Function
 
         Private Shared Sub PumpMessages()
