@@ -9,8 +9,8 @@ Partial Module Main
     ''' </summary>
     <STAThread>
     Public Sub Main()
-        ' Once a second, the frame count kept at 390 is copied to FPSNum for the display at
-        ' 2759 and started again.
+        ' Once a second, the frame count kept in FPS is copied to FPSNum for the display and
+        ' started again.
         Task.Run(Sub()
                      Do
                          Thread.Sleep(1000)
@@ -19,8 +19,8 @@ Partial Module Main
                      Loop
                  End Sub)
 
-' Every return to the title comes back here: from the ending (314), the end of a replay (424) and
-' game over (2957, 2974). That re-runs initialization, reloads BGM and settings, and resets Score,
+' Every return to the title comes back here: from the ending, the end of a replay and
+' game over. That re-runs initialization, reloads BGM and settings, and resets Score,
 ' HP and MAPNUMS.
 start:
         If DX.DxLib_Init() = -1 Then
@@ -42,7 +42,7 @@ start:
         Bend = DX.LoadSoundMem("BGM\ending.mp3")
         BDANMA = DX.LoadSoundMem("BGM\danmaku.mp3")
         RandomSeed = New Random(2929)
-        ' ReNum is the playback line counter used at 400. It must restart at 0 for each run.
+        ' ReNum is the playback line counter. It must restart at 0 for each run.
         ReNum = 0
         If COM Then
             BallActive = True
@@ -57,7 +57,7 @@ start:
             MapSs = rs.ReadLine()
             Cont = rs.ReadLine()
             ' ContMax keeps the starting number of continues. It is written with the remaining
-            ' Cont into the clear record at 298.
+            ' Cont into the clear record.
             ContMax = Cont
             ContBo = rs.ReadLine()
             ReplayON = rs.ReadLine()
@@ -84,7 +84,7 @@ start:
                 ws.Write("")
             End Using
         End If
-        ' These are the values of BallPattern 0 in the tables at 3070 and 3098.
+        ' These are the values of BallPattern 0 in the tables where the pattern changes.
         BallOuch = 3
         BallSleep = 12
         DX.ChangeWindowMode(WindowMode)
@@ -105,7 +105,7 @@ start:
             DX.ClearDrawScreen()
             DX.DrawGraph(0, 0, Title, 0)
             ' Without save data only one item is drawn, and Enter starts a new run whatever
-            ' StartInt holds (160).
+            ' StartInt holds.
             If My.Settings.OKSAVEDATA Then
                 If My.Settings.HappiOK = False Then
                     DX.DrawString(255, 380, "最初から始める" & vbCrLf & "途中から始める" & vbCrLf & "クリアデータ", SaikaiColor)
@@ -126,7 +126,7 @@ start:
                 End If
             End If
             ' StartInt may reach 3 only once HappiOK is set, matching the fourth menu item drawn
-            ' at 82.
+            ' above.
             If My.Settings.HappiOK = False Then
                 If DX.CheckHitKey(DX.KEY_INPUT_S) = 1 Or DX.CheckHitKey(DX.KEY_INPUT_DOWN) = 1 Then
                     If StartInt < 2 Then
@@ -182,8 +182,8 @@ start:
                                     HP = .HP
                                     Score = .Score
                                     ' MX and MapNum are saved as they were and loaded one lower.
-                                    ' MAPNUMS is raised by one at 226 before the map loads, and MX
-                                    ' by one at 454 before a column spawns. The resumed run
+                                    ' MAPNUMS is raised by one before the map loads, and MX
+                                    ' by one before a column spawns. The resumed run
                                     ' therefore reloads the saved stage and spawns the saved
                                     ' column again.
                                     MX = .MX - 1
@@ -192,8 +192,8 @@ start:
                                     Px = .PX
                                 End If
                             End With
-                            ' SaveOn stops 357 from overwriting the restored Px, Py and MX with
-                            ' start values. It is cleared at 364, so only the first stage after
+                            ' SaveOn stops the stage start from overwriting the restored Px, Py and MX with
+                            ' start values. It is cleared there, so only the first stage after
                             ' resuming keeps them.
                             SaveOn = True
                             Happi = False
@@ -225,8 +225,8 @@ start:
         End If
         If RePlayPlay Then
             Using rs As New StreamReader(AppPath() & "Data\" & ReplayFile)
-                ' Header fields in order are HP, Score, MX, MAPNUMS, Py, Px, matching the write at
-                ' 173. Each string is converted to the target variable's type on assignment.
+                ' Header fields in order are HP, Score, MX, MAPNUMS, Py, Px, matching the write
+                ' above. Each string is converted to the target variable's type on assignment.
                 RePlayLoad = rs.ReadLine().Split(",")
                 HP = RePlayLoad(0)
                 Score = RePlayLoad(1)
@@ -236,7 +236,7 @@ start:
                 Px = RePlayLoad(5)
             End Using
         End If
-        ' One pass of this loop per stage. The inner loop at 383 is the per-frame loop.
+        ' One pass of this loop per stage. The inner loop is the per-frame loop.
         Do Until False
 
             HPUPcolor = DX.GetColor(255, 255, 255)
@@ -275,13 +275,13 @@ start:
                 EBom(Hrx) = False
                 EBomCoundDown(Hrx) = Nothing
             Next
-            ' -1000 is the idle value for the death countdowns at 516 and 660.
+            ' -1000 is the idle value for the death countdowns E11Sco and KuzuSco.
             E11Sco = -1000
             KuzuSco = -1000
 
 
-            ' MAPNUMS is raised before the map file and BGM are chosen. That is why the resume at
-            ' 144 stores one less.
+            ' MAPNUMS is raised before the map file and BGM are chosen. That is why the resume
+            ' from save data stores one less.
             MAPNUMS += 1
             ' In Happi mode stage 9 is skipped. This runs before the BGM Select, so stage 10
             ' plays its own track.
@@ -393,7 +393,7 @@ start:
             ' Map file layout: the first line is the column count (LastMX). It is followed by 24
             ' lines, one per row, each holding "."-separated cell values for columns 1 onward.
             ' Cells past LastMX are ignored and missing cells stay 0. Row r spawns at y = r*20-20
-            ' (463), so row 1 is y 0 and row 24 is y 460.
+            ' so row 1 is y 0 and row 24 is y 460.
             Try
                 Using rs As New StreamReader(AppPath() & "Data\Map" & MAPNUMS & ".dat")
                     LastMX = rs.ReadLine
@@ -435,19 +435,19 @@ reck:
                 Next
             End Try
             For Hrx As Integer = 1 To Hr
-                ' -100 is past the -10 edge test at 836.
+                ' -100 is past the -10 edge test for shots.
                 Bx(Hrx) = -100
                 By(Hrx) = -100
             Next
-            ' Ps is the margin kept from the right and bottom edges by the movement checks at 2851
-            ' and 2876. For example, Px can only step right while below 608.
+            ' Ps is the margin kept from the right and bottom edges by the movement checks
+            ' of the frame loop. For example, Px can only step right while below 608.
             Ps = 32
             DX.SetDrawScreen(DX.DX_SCREEN_BACK)
             ' DX Library applies this colour key to images loaded after the call, so images loaded
-            ' from here on treat pure green as transparent rather than the black set at 170.
+            ' from here on treat pure green as transparent rather than the black set before the stage loop.
             DX.SetTransColor(0, 255, 0)
 
-            ' A fresh stage starts Px at -50. StartFlag then slides it in at 501 while StopFlag
+            ' A fresh stage starts Px at -50. StartFlag then slides it in while StopFlag
             ' locks movement and firing.
             If SaveOn = False Then
                 Py = 210
@@ -457,7 +457,7 @@ reck:
                 StopFlag = True
             End If
             SaveOn = False
-            ' The stage name is drawn for 200 frames (710).
+            ' The stage name is drawn for 200 frames.
             CourseSl = 200
             Scroll = True
             UpUp = 0
@@ -483,7 +483,7 @@ reck:
                 End If
                 FPS += 1
                 ' One line per frame, "Px,Py,BallPattern,ReplayBall", is appended while neither
-                ' the intro (StartFlag) nor the outro (EndFlag) is running. Playback at 399 reads
+                ' the intro (StartFlag) nor the outro (EndFlag) is running. Playback reads
                 ' under the same condition, so line n of the body matches frame n of the run. The
                 ' file is reopened in append mode every frame.
                 If ReplayON And EndFlag = False And StartFlag = False Then
@@ -504,9 +504,9 @@ reck:
                             rs.ReadLine()
                         Next
                         ReStr = rs.ReadLine()
-                        ' "MAPNUM=n" sets MAPNUMS directly. "MAPRELOAD" ends the stage loop at
-                        ' 3141, and the outer loop then adds one at 226. After either line,
-                        ' RePlayLoad still holds the previous frame's fields, and 427-430 apply
+                        ' "MAPNUM=n" sets MAPNUMS directly. "MAPRELOAD" ends the stage loop,
+                        ' and the outer loop then adds one to MAPNUMS. After either line,
+                        ' RePlayLoad still holds the previous frame's fields, and the lines below apply
                         ' them again.
                         If Left(ReStr, 7) = "MAPNUM=" Then
                             MAPNUMS = Right(ReStr, Len(ReStr) - 7)
@@ -533,13 +533,13 @@ reck:
                         End If
                     End Using
                     ' Per-frame fields are Px, Py, BallPattern and the fire flag, in that order.
-                    ' This differs from the header read at 178, which lists Py before Px.
+                    ' This differs from the header read before the stage loop, which lists Py before Px.
                     Px = RePlayLoad(0)
                     Py = RePlayLoad(1)
                     BallPattern = RePlayLoad(2)
                     RePlayPlayBall = RePlayLoad(3)
-                    ' These three value pairs must match the tables at 3070 and 3098. BallOuch is
-                    ' the Eb taken per hit at 978. BallSleep is loaded into Bs at 3011 as the
+                    ' These three value pairs must match the tables where a key changes the pattern. BallOuch is
+                    ' the Eb taken per hit. BallSleep is loaded into Bs on each shot as the
                     ' frames between shots.
                     Select Case BallPattern
                         Case 0
@@ -552,7 +552,7 @@ reck:
                             BallOuch = 12
                             BallSleep = 48
                     End Select
-                    ' A recorded pattern change clears live B slots, as a key change does at 3082.
+                    ' A recorded pattern change clears live B slots, as a key change does.
                     ' Playback then leaves the same shots alive as the recorded run did.
                     If RePlayPlayBallPatternBuffer <> BallPattern Then
                         For Hrx As Integer = 1 To Hr
@@ -566,7 +566,7 @@ reck:
                     RePlayPlayBallPatternBuffer = BallPattern
                 End If
                 ' Each filled cell of column MX takes the first free slot and enters at x 639. An
-                ' empty cell (0) exits at 457 without taking a slot, and a cell that finds no free
+                ' empty cell (0) exits without taking a slot, and a cell that finds no free
                 ' slot is dropped.
                 If MapNum >= 15 And Scroll = True And EndFlag = False Then
                     MX += 1
@@ -596,8 +596,8 @@ reck:
                     MapNum = Int(Rnd() * 62893)
                 End If
 
-                ' Reaching the last column starts the outro. EndFlag blocks further spawning at
-                ' 453, and StopFlag locks movement and firing.
+                ' Reaching the last column starts the outro. EndFlag blocks further spawning,
+                ' and StopFlag locks movement and firing.
                 If MX = LastMX And EndFlag = False Then
                     DX.ClearDrawScreen()
                     StopFlag = True
@@ -643,7 +643,7 @@ reck:
                         HpFlag = False
                     End If
                 End If
-                ' E11Sco runs as a small state machine. -1000 means idle, and a defeat at 1042
+                ' E11Sco runs as a small state machine. -1000 means idle, and a defeat by a shot
                 ' sets it to 100. Each frame subtracts one, and on reaching 0 it is parked at
                 ' -300. On the next frame the Else branch sees a value other than -1000 and runs
                 ' the cleanup exactly once. A defeat therefore shows 100 frames of the knocked-out
@@ -662,8 +662,8 @@ reck:
                     Next
                 Else
                     ' Cleanup frees only the slots holding EnemyNum 11, so other enemies on screen
-                    ' survive. Scroll restarts the map advance at 453. HpFlag starts the
-                    ' score-to-HP conversion at 508.
+                    ' survive. Scroll restarts the map advance. HpFlag starts the
+                    ' score-to-HP conversion.
                     If E11Sco <> -1000 Then
                         E11Sco = -1000
                         Scroll = True
@@ -679,7 +679,7 @@ reck:
                         HpFlag = True
                     End If
                 End If
-                ' Same countdown scheme as E11Sco. E18Sco is also put back to -1000 at 369 at
+                ' Same countdown scheme as E11Sco. E18Sco is also put back to -1000 at
                 ' every stage start.
                 If E18Sco > 0 Then
                     E18Sco -= 1
@@ -701,7 +701,7 @@ reck:
                     ' Every slot is freed here, not just the EnemyNum 18 ones. Each gets EnemyNum
                     ' -48572, which no test in this loop compares against, so nothing left behind
                     ' matches a special or boss number. E18Bo is cleared as well, which restores
-                    ' the rightward shots and sprite chosen at 737, 762, 2745 and 3012.
+                    ' the rightward shots and sprite that E18Bo chooses.
                     If E18Sco <> -1000 Then
                         E18Sco = -1000
                         Scroll = True
@@ -717,7 +717,7 @@ reck:
                         BomFlag = False
                     End If
                 End If
-                ' Same countdown scheme; the defeat that starts it is at 1048.
+                ' Same countdown scheme; a defeat in its own shot box starts it.
                 If E23Sco > 0 Then
                     E23Sco -= 1
                     If E23Sco = 0 Then
@@ -746,7 +746,7 @@ reck:
                         HpFlag = True
                     End If
                 End If
-                ' Unlike the other bosses, this countdown is started at 1476, when Eb runs out
+                ' Unlike the other bosses, this countdown is started when Eb runs out
                 ' through the once-a-second drain of pattern 10, and not by a shot.
                 If E28Sco > 0 Then
                     E28Sco -= 1
@@ -763,7 +763,7 @@ reck:
                     If E28Sco <> -1000 Then
                         E28Sco = -1000
                         Scroll = True
-                        ' The score test has to come before EnemyNum is overwritten at 624 in the
+                        ' The score test has to come before EnemyNum is overwritten in the
                         ' same pass. Otherwise no slot would still read 28 and the EScore would be
                         ' lost.
                         For Hrx As Integer = 1 To Hr
@@ -779,7 +779,7 @@ reck:
                         HpFlag = True
                     End If
                 End If
-                ' Same countdown scheme; the defeat that starts it is at 1051.
+                ' Same countdown scheme; a defeat in its own shot box starts it.
                 If E32Sco > 0 Then
                     E32Sco -= 1
                     If E32Sco = 0 Then
@@ -812,7 +812,7 @@ reck:
                         E18Bo = False
                     End If
                 End If
-                ' KuzuSco starts at 500 from 1077, so the first value these tests see is 499.
+                ' KuzuSco starts at 500, so the first value these tests see is 499.
                 ' Within each 100-frame block, Aka is swapped through four images. For example,
                 ' 490 loads 18.png, 470 loads 8.png, 450 loads 19.png and 425 loads 17.png. At 10
                 ' the EnemyNum 42 slots are switched off.
@@ -847,7 +847,7 @@ reck:
                 Else
                     ' After -300 is reached, the cleanup waits for a fade. KuzuB lifts the
                     ' background gray by one level a frame until it reaches 255. KuzuB is set to 0
-                    ' only at 67. A fade starting from 0 therefore takes 255 frames, and a later
+                    ' only at start. A fade starting from 0 therefore takes 255 frames, and a later
                     ' one that finds KuzuB already at 255 cleans up at once.
                     If KuzuSco <> -1000 Then
                         If KuzuB = 255 Then
@@ -1063,8 +1063,8 @@ reck:
                             Qu(Ex(Hrx) - 10, Ey(Hrx) - 10, Ex(Hrx) + Eh(Hrx), Ey(Hrx) + 20)
                         End If
 
-                        ' The bomb kind is picked by comparing Eg with the exact text set at 1388
-                        ' and 2244. Changing either string breaks the match.
+                        ' The bomb kind is picked by comparing Eg with the exact text set by
+                        ' the spawning code. Changing either string breaks the match.
                         If EBom(Hrx) Then
                             EBomCoundDown(Hrx) -= 1
                             If EBomCoundDown(Hrx) <= 0 Then
@@ -1105,7 +1105,7 @@ reck:
                                 If Eg(Hrx) = "／^o^＼ﾌｯｼﾞｯｻｰﾝ" Then
                                     ' Bursts up to 30 EBall rising at 0 to 9 px a frame, with 0
                                     ' replaced by -3. The enemy stays alive with a new Eg, so the
-                                    ' text test at 874 no longer matches it.
+                                    ' text test no longer matches it.
                                     For BM1 As Integer = 1 To 30
                                         For BM2 As Integer = 1 To Hr
                                             If EBall(BM2) = False Then
@@ -1182,7 +1182,7 @@ reck:
                                     Qu2(Bx(Hrxx) - 10, By(Hrxx) - 10, Bx(Hrxx) + 20, By(Hrxx) + 20)
 
                                     ' A shot does not damage EnemyNum 99. It sets Es to -5, so
-                                    ' 1212 moves it right, and it moves vertically away from Py at
+                                    ' it moves right, and it moves vertically away from Py at
                                     ' one fifth of the gap per frame. For example, Ey 200 and Py
                                     ' 100 give Esy 20, downward.
                                     If EnemyNum(Hrx) = 99 Then
@@ -1222,7 +1222,7 @@ reck:
 
                                 ' Contact between 42 and any 99 turns NTR on for 400 frames and
                                 ' removes every 99. Only while NTR is on does 42 take damage from
-                                ' shots (1061).
+                                ' shots.
                                 If EnemyNum(Hrx) = 42 And EnemyNum(Hrxx) = 99 Then
                                     If Ex(Hrxx) - 10 <= Ex(Hrx) + Eh(Hrx) And Ex(Hrxx) + 20 >= Ex(Hrx) And Ey(Hrxx) - 240 <= Ey(Hrx) And Ey(Hrxx) + 30 >= Ey(Hrx) Then
                                         NTR = True
@@ -1260,7 +1260,7 @@ reck:
                                         End If
                                         If BallPattern <> 2 Then
                                             ' 1192 lies past the 640 edge, so the shot slot is
-                                            ' freed at 836.
+                                            ' freed by the edge test.
                                             Bx(Hrxx) = 1192
                                             By(Hrxx) = 1192
                                             B(Hrxx) = False
@@ -1312,7 +1312,7 @@ reck:
                             End If
                         Next
                         ' Entrance moves: the listed numbers slide 1 px a frame toward their stop
-                        ' column. They hold BossFlag True, which blocks firing at 2985, until they
+                        ' column. They hold BossFlag True, which blocks firing, until they
                         ' arrive. Their fire patterns set BossFlag back to False.
                         If EnemyNum(Hrx) = 11 And Ex(Hrx) > 400 Then
                             Ex(Hrx) -= 1
@@ -1410,7 +1410,7 @@ reck:
                                     Next
                                 End If
                             End If
-                            ' Keeps Py in the 150 to 320 band, the band pattern 11 spares at 1538.
+                            ' Keeps Py in the 150 to 320 band, the band pattern 11 spares.
                             If E30X Then
                                 If Py < 150 Then
                                     Py = 150
@@ -1638,7 +1638,7 @@ reck:
                                 Case 6
                                     ' 1 in 20 chance a frame, spawning a bomb (EnemyNum 17) 100 px
                                     ' right of and 80 px below the spawner. It moves right and
-                                    ' bursts through 874 after 50 frames.
+                                    ' bursts after 50 frames.
                                     If Int(Rnd() * 20) = Nothing And Ex(Hrx) >= 0 Then
                                         BossFlag = False
                                         For SYO As Integer = 1 To Hr
@@ -1669,7 +1669,7 @@ reck:
                                         ' between y 0 and 460 and Ex at or left of 500. Above Eb
                                         ' 100 the speeds are 3 and ±3, otherwise 2 and ±6. E23Bo
                                         ' picks the sign, and it flips whenever any bouncing enemy
-                                        ' hits an edge (2600).
+                                        ' hits an edge.
                                         E23num += 1
                                         If E23num >= 3 Then
                                             E23num = Nothing
@@ -1829,7 +1829,7 @@ reck:
                                             End If
                                         End If
                                         ' Patterns 11 and 13 search only up to Hr-1, so they never
-                                        ' take slot Hr, which 2767 treats as overflow.
+                                        ' take slot Hr, which the sprite-over display treats as overflow.
                                         For RART As Integer = 1 To Hr - 1
                                             If EBall(RART) = False Then
                                                 EBall(RART) = True
@@ -2327,7 +2327,7 @@ reck:
                                                         Aka = DX.LoadGraph("Aka\9.png")
                                                         ' -9876 in KuzuNum2 marks that the pair of EnemyNum
                                                         ' 30 has been spawned for this attack. Attacks that
-                                                        ' write KuzuNum2 (1896, 1951, 2413) clear the mark,
+                                                        ' write KuzuNum2 clear the mark,
                                                         ' so a later round can spawn another pair.
                                                         If KuzuNum2 <> -9876 Then
                                                             E30X = True
@@ -3097,8 +3097,8 @@ reck:
                             End If
                         End If
                         ' EnemyNum 20 wears down other enemies in its box by 1 a frame, removing
-                        ' them once Eb goes below 0. It also absorbs EBall. The Happi targeting at
-                        ' 773 skips 20.
+                        ' them once Eb goes below 0. It also absorbs EBall. The Happi targeting
+                        ' skips 20.
                         If EnemyNum(Hrxx) = 20 And EnemyNum(Hrx) <> 20 Then
                             If Ex(Hrxx) - 10 <= Ex(Hrx) And Ex(Hrxx) + 120 >= Ex(Hrx) And Ey(Hrxx) - 10 <= Ey(Hrx) And Ey(Hrxx) + 20 >= Ey(Hrx) Then
                                 Eb(Hrx) -= 1
@@ -3159,14 +3159,14 @@ reck:
                 If EBall(Hr) Or B(Hr) Or Enemy(Hr) Then
                     DX.DrawString(320, 240, "!!Sprait Over!!", DX.GetColor(0, 0, 255))
                 End If
-                ' BallHeat counts down from 255 by one a frame (3061), so an overheat blocks
+                ' BallHeat counts down from 255 by one a frame, so an overheat blocks
                 ' pattern 1 for 255 frames as the text fades.
                 If BallHeat <> Nothing Then
                     DX.DrawString(370, 448, "!オーバーヒート!", DX.GetColor(0, BallHeat, 0))
                 End If
 
                 If RePlayPlay = True Then
-                    ' Holding S or Down during playback (2888) presents only every fifth frame.
+                    ' Holding S or Down during playback presents only every fifth frame.
                     If ReBo Then
                         If ReBoNum = 4 Then
                             DX.ScreenFlip()
@@ -3210,7 +3210,7 @@ reck:
                         End If
                         If DX.CheckHitKey(DX.KEY_INPUT_RETURN) = 1 Then
                             ' Both answers end the program. YES stores MX and MAPNUMS as they are
-                            ' now, and the resume at 143 subtracts one from each.
+                            ' now, and the resume subtracts one from each.
                             If Bl Then
                                 With My.Settings
                                     .MX = MX
@@ -3406,7 +3406,7 @@ reck:
                         ' and False.
                         If DX.CheckHitKey(DX.KEY_INPUT_Z) = 1 Or DX.CheckHitKey(DX.KEY_INPUT_SPACE) = 1 Or BallActive = True Or RePlayPlayBall = True Then
                             ReplayBall = -1
-                            ' Bs is the cooldown. A shot sets it to BallSleep, and 3062 counts it
+                            ' Bs is the cooldown. A shot sets it to BallSleep, and each frame counts it
                             ' down. For example, pattern 0 fires once every 12 frames.
                             If Bs <= Nothing Then
                                 ' Happi mode tries 10 shots per frame, each taking the first free
@@ -3417,7 +3417,7 @@ reck:
                                     HappiX = 1
                                 End If
                                 For HappiM123 As Integer = 1 To HappiX
-                                    ' In pattern 1 each shot costs 5 BallSpeedHeat, and 3063
+                                    ' In pattern 1 each shot costs 5 BallSpeedHeat, and the frame loop
                                     ' restores 1 a frame up to 100. At one shot per 4 frames the
                                     ' net loss is 1 per shot, so about 400 frames of held fire
                                     ' overheat it.
