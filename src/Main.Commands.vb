@@ -188,7 +188,7 @@ Partial Module Main
             End Using
             ' The box is drawn after the rows so that rows scrolled upward are hidden behind the
             ' header band. The header text must come after the box.
-            DX.DrawBox(0, 0, 640, 40, DX.GetColor(0, 0, 0), 1)
+            DX.DrawBox(0, 0, 640, 40, DX.GetColor(0, 0, 0), DX.TRUE)
             DX.DrawString(19, 19, "プレイヤー名", DX.GetColor(255, 255, 255))
             DX.DrawString(150, 19, "プレイ時間", DX.GetColor(255, 255, 255))
             DX.DrawString(350, 19, "復活回数", DX.GetColor(255, 255, 255))

@@ -103,7 +103,7 @@ start:
         ' every pass.
         Do Until False
             DX.ClearDrawScreen()
-            DX.DrawGraph(0, 0, Title, 0)
+            DX.DrawGraph(0, 0, Title, DX.FALSE)
             ' Without save data only one item is drawn, and Enter starts a new run whatever
             ' StartInt holds.
             If My.Settings.OKSAVEDATA Then
@@ -326,7 +326,7 @@ start:
                 DX.SetBackgroundColor(255, 255, 255)
                 DX.ClearDrawScreen()
                 Ending = DX.LoadGraph("Aka\Ending.png")
-                DX.DrawGraph(0, 0, Ending, 1)
+                DX.DrawGraph(0, 0, Ending, DX.TRUE)
                 DX.ScreenFlip()
                 System.Threading.Thread.Sleep(1000)
                 Do Until DX.CheckHitKey(DX.KEY_INPUT_RETURN)
@@ -341,7 +341,7 @@ start:
                 ' jumps straight to the final offset of -1400.
                 For Lasts As Integer = 1 To 1400
                     DX.ClearDrawScreen()
-                    DX.DrawGraph(0, -Lasts, Last, 0)
+                    DX.DrawGraph(0, -Lasts, Last, DX.FALSE)
                     DX.ScreenFlip()
                     Thread.Sleep(20)
                     If DX.ProcessMessage() = -1 Then
@@ -349,7 +349,7 @@ start:
                     End If
                     If DX.CheckHitKey(DX.KEY_INPUT_RETURN) = 1 Then
                         DX.ClearDrawScreen()
-                        DX.DrawGraph(0, -1400, Last, 0)
+                        DX.DrawGraph(0, -1400, Last, DX.FALSE)
                         DX.ScreenFlip()
                         Exit For
                     End If
@@ -375,7 +375,7 @@ start:
                 ' enables the fourth title item.
                 If My.Settings.HappiOK = False Then
                     DX.ClearDrawScreen()
-                    DX.DrawGraph(0, 0, DX.LoadGraph("Aka\HappiOpen.png"), 0)
+                    DX.DrawGraph(0, 0, DX.LoadGraph("Aka\HappiOpen.png"), DX.FALSE)
                     DX.ScreenFlip()
                     Do Until DX.CheckHitKey(DX.KEY_INPUT_RETURN) = 1
                         If DX.ProcessMessage() = -1 Then
@@ -3188,7 +3188,7 @@ reck:
                     Dim WhatSave As Integer = DX.LoadGraph("Aka\WhatSave.png")
                     Do Until False
                         DX.ClearDrawScreen()
-                        DX.DrawGraph(0, 0, WhatSave, 0)
+                        DX.DrawGraph(0, 0, WhatSave, DX.FALSE)
                         If Bl Then
                             DX.DrawString(270, 300, "●YES" & vbCrLf & "　NO", DX.GetColor(255, 255, 255))
                         Else
@@ -3323,7 +3323,7 @@ reck:
                         Dim ContinueGraph As Integer = DX.LoadGraph("Aka\Continue.png")
                         Do Until False
                             DX.ClearDrawScreen()
-                            DX.DrawGraph(0, 0, ContinueGraph, 0)
+                            DX.DrawGraph(0, 0, ContinueGraph, DX.FALSE)
                             DX.DrawString(260, 180, "残り" & Cont & "回", DX.GetColor(255, 255, 255))
                             If ContYes Then
                                 DX.DrawString(270, 300, "●YES" & vbCrLf & "　NO", DX.GetColor(255, 255, 255))
@@ -3361,7 +3361,7 @@ reck:
                                     DX.DeleteGraph(ContinueGraph)
                                     Threading.Thread.Sleep(500)
                                     DX.ClearDrawScreen()
-                                    DX.DrawGraph(0, 0, DX.LoadGraph("Aka\gameover.png"), 0)
+                                    DX.DrawGraph(0, 0, DX.LoadGraph("Aka\gameover.png"), DX.FALSE)
                                     DX.ScreenFlip()
                                     Do Until False
                                         If DX.CheckHitKey(DX.KEY_INPUT_RETURN) = 1 Then
@@ -3382,7 +3382,7 @@ reck:
                         DX.DeleteGraph(ContinueGraph)
                     Else
                         DX.ClearDrawScreen()
-                        DX.DrawGraph(0, 0, DX.LoadGraph("Aka\gameover.png"), 0)
+                        DX.DrawGraph(0, 0, DX.LoadGraph("Aka\gameover.png"), DX.FALSE)
                         DX.ScreenFlip()
                         Do Until False
                             If DX.CheckHitKey(DX.KEY_INPUT_RETURN) = 1 Then
