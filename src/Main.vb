@@ -180,6 +180,6 @@ Module Main
     Dim BallOuch As Integer
     Dim BallSpeedHeat As Integer
     Dim BallHeat As Integer
-    Dim SAVEON As Boolean
+    Dim SaveOn As Boolean
     Dim HPUPcolor, EnemyColor, EnemyBallColor As UInteger
 End Module
