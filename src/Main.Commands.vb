@@ -89,11 +89,11 @@ Partial Module Main
             Cont = Right(C, Len(C) - 5)
         End If
         If C = "COM" Then
-            ' IIf flips the current value, so each COM command toggles it.
-            COM = IIf(COM, False, True)
+            ' Each COM command toggles it.
+            COM = Not COM
         End If
         If C = "HAPPI" Then
-            Happi = IIf(Happi, False, True)
+            Happi = Not Happi
         End If
         If Left(C, 3) = "HR=" Then
             ' Hr is assigned before any ReDim. A non-numeric value therefore throws before any

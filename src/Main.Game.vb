@@ -152,8 +152,7 @@ start:
             ' it back, and the text colour flips between white and black to stay readable.
             If DX.CheckHitKey(DX.KEY_INPUT_F7) = 1 Then
                 DX.GraphFilter(Title, DX.DX_GRAPH_FILTER_INVERT)
-                ' IIf here simply toggles the flag.
-                SaikaiChangeColor = IIf(SaikaiChangeColor = False, True, False)
+                SaikaiChangeColor = Not SaikaiChangeColor
                 If SaikaiChangeColor Then
                     SaikaiColor = DX.GetColor(0, 0, 0)
                 Else
